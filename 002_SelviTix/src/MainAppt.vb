@@ -9,6 +9,14 @@ Public Class MainAppt
     Dim remshow As Boolean = False
     Dim frm As ReminderForm
     Dim wkpath As String = "" 'get from  registry
+
+    <STAThread()> _
+    Public Shared Sub Main()
+        ' The tray icon lives until Exit ends the message loop.
+        Dim appt As New MainAppt
+        Application.Run()
+    End Sub
+
     Sub New()
         ' will create a context menu
         ' for our tray icon.
@@ -48,14 +56,15 @@ Public Class MainAppt
         nicon.Visible = True
 
         Dim regkey As RegistryKey
-        regkey = Registry.CurrentUser.OpenSubKey("Software\GalsaLia Software\GalsaLia!")
+        ' Both keys are made on a first start, so the reads below and the menu find them.
+        regkey = Registry.CurrentUser.CreateSubKey("Software\GalsaLia Software\GalsaLia!")
         ' The default is used when the Path value is missing.
         wkpath = regkey.GetValue("Path", "C:\Program Files\GalsaLia")
         regkey.Close()
 
         cmenu.MenuItems.Item(0).DefaultItem = True
 
-        regkey = Registry.CurrentUser.OpenSubKey("Software\Microsoft\Windows\CurrentVersion\Run")
+        regkey = Registry.CurrentUser.CreateSubKey("Software\Microsoft\Windows\CurrentVersion\Run")
         Dim s As String = regkey.GetValue("SelviTix", "")
         regkey.Close()
         If s <> "" Then
@@ -95,8 +104,9 @@ Public Class MainAppt
             s.Checked = False
         Else
             regkey.SetValue("SelviTix", wkpath & "\SelviTix.exe")
-            s.Checked = False
+            s.Checked = True
         End If
+        regkey.Close()
 
     End Sub
 
@@ -119,6 +129,7 @@ Public Class MainAppt
         Else
             s.Checked = True
         End If
+        regkey.Close()
 
     End Sub
 

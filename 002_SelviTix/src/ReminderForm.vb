@@ -296,6 +296,11 @@ Public Class SysDB
         Return GetReader(sql, cn)
     End Function
 
+    ' A command on the shared connection, for SQL that takes its values as parameters.
+    Public Function GetCommand(ByVal sql As String) As OleDbCommand
+        Return New OleDbCommand(sql, cn)
+    End Function
+
     Public Function GetReader(ByVal sql As String, ByVal conn As OleDbConnection) As OleDbDataReader
         Dim cmd As New OleDbCommand(sql, conn)
         ' The reader keeps the connection busy until it is closed.

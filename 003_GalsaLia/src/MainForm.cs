@@ -2,6 +2,7 @@ using System;
 using System.Data.OleDb;
 using System.Windows.Forms;
 using Microsoft.VisualBasic;
+using SelviTix;
 
 namespace GalsaLia
 {
@@ -580,7 +581,8 @@ namespace GalsaLia
 		
 		private void SaveDiet()
 		{
-			
+			settings.CalorieDateTime = chkShowDateTime.Checked;
+			settings.SaveSettings();
 		}
 		
 		private void LoadDiet()
