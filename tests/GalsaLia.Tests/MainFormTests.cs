@@ -68,30 +68,32 @@ namespace GalsaLia.Tests
 		// A new entry is dated now in the current culture's text, which reads back as today.
 		public static void EyeExamNotesAreAddedThenUpdated()
 		{
-			Install();
-			MainForm f = Open();
-			Get<RichTextBox>(f, "rtfEye").Text = "Left 20/20";
-			f.Close();
-			f = Open();
-			ComboBox cb = Get<ComboBox>(f, "cbEyeExamDate");
-			Check(cb.Items.Count == 1 && ((Symptom) cb.Items[0]).DateStamp.Date == DateTime.Today, "one exam, dated today");
-			Check(Get<RichTextBox>(f, "rtfEye").Text.Contains("Left 20/20"), "notes shown");
-			Get<RichTextBox>(f, "rtfEye").Text = "Right 20/40";
-			f.Close();
-			Check(Convert.ToInt32(Value(Data, "select count(*) as v from hdOptometry")) == 1 && ((string) Value(Data, "select notes as v from hdOptometry")).Contains("Right 20/40"), "updated in place");
+			AddedThenUpdated("rtfEye", "hdOptometry", f =>
+			{
+				ComboBox cb = Get<ComboBox>(f, "cbEyeExamDate");
+				Check(cb.Items.Count == 1 && ((Symptom) cb.Items[0]).DateStamp.Date == DateTime.Today, "one exam, dated today");
+			});
 		}
 
 		public static void RecommendationIsAddedThenUpdated()
 		{
+			AddedThenUpdated("rtfRecommend", "hdRecommendations", f => { });
+		}
+
+		// Notes written in a new data file are saved on closing, shown again, and a second edit
+		// updates the same row.
+		private static void AddedThenUpdated(string box, string table, Action<MainForm> reopened)
+		{
 			Install();
 			MainForm f = Open();
-			Get<RichTextBox>(f, "rtfRecommend").Text = "Walk daily";
+			Get<RichTextBox>(f, box).Text = "First note";
 			f.Close();
 			f = Open();
-			Check(Get<RichTextBox>(f, "rtfRecommend").Text.Contains("Walk daily"), "shown again");
-			Get<RichTextBox>(f, "rtfRecommend").Text = "Swim";
+			reopened(f);
+			Check(Get<RichTextBox>(f, box).Text.Contains("First note"), "shown again");
+			Get<RichTextBox>(f, box).Text = "Second note";
 			f.Close();
-			Check(Convert.ToInt32(Value(Data, "select count(*) as v from hdRecommendations")) == 1 && ((string) Value(Data, "select notes as v from hdRecommendations")).Contains("Swim"), "updated in place");
+			Check(Convert.ToInt32(Value(Data, "select count(*) as v from " + table)) == 1 && ((string) Value(Data, "select notes as v from " + table)).Contains("Second note"), "updated in place");
 		}
 
 		public static void DietDiaryKeepsShowDateTime()

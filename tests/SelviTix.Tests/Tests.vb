@@ -20,7 +20,9 @@ Module Tests
             End Try
         Next
         Console.WriteLine("SelviTix: " & failed & " failed")
-        Application.Exit()
+        ' Exits from a running message loop, as the program's Exit does, so the icons leave the tray.
+        AddHandler Application.Idle, Sub() Application.Exit()
+        Application.Run()
         Return If(failed = 0, 0, 1)
     End Function
 
