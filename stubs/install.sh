@@ -16,5 +16,6 @@ if [ ! -f data.db ]; then
 fi
 mono DBUpdater.exe /update data.db
 mono DBUpdater.exe /restore data.db
-DEST="$dest" csharp -e 'var k = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\\GalsaLia Software\\GalsaLia!"); k.SetValue("Path", System.Environment.GetEnvironmentVariable("DEST")); k.Close(); k = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Run"); k.SetValue("SelviTix", System.Environment.GetEnvironmentVariable("DEST") + "\\SelviTix.exe"); k.Close();'
+# Path ends in / so that Path & "\GalsaLia.exe" names a file in this folder under Mono as well.
+DEST="$(pwd)/" csharp -e 'var k = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\\GalsaLia Software\\GalsaLia!"); k.SetValue("Path", System.Environment.GetEnvironmentVariable("DEST")); k.Close(); k = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\\Microsoft\\Windows\\CurrentVersion\\Run"); k.SetValue("SelviTix", System.Environment.GetEnvironmentVariable("DEST") + "\\SelviTix.exe"); k.Close();'
 echo "Installed in $dest"
