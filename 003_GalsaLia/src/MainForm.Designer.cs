@@ -18,7 +18,8 @@ namespace GalsaLia
 		private Button btnRemovePrescription, btnRenameEyeExam, btnRemoveEyeExam;
 		private ComboBox cbEyeExamDate, cbDefaultFont, cbDefaultFontSize, cbPrinterFont, cbPrinterFontSize, cbColorScheme, cbSelectChart, cbSelectChart1, cbSelectChart2;
 		private DateTimePicker dtAvgStart, dtAvgEnd, dtpCalPrintStart, dtReleaseStart;
-		private ListView lvWeight, lvEstrogen;
+		private ListView lvWeight, lvEstrogen, lvCalories;
+		private Label lblAvgCalories;
 
 		protected override void Dispose(bool disposing)
 		{
@@ -117,6 +118,14 @@ namespace GalsaLia
 			chkShowDateTime = Add(p, new CheckBox(), "chkShowDateTime", "Show date and time", 8, 8, 200, 20);
 			dtAvgStart = Add(p, new DateTimePicker(), "dtAvgStart", null, 8, 36, 200, 20);
 			dtAvgEnd = Add(p, new DateTimePicker(), "dtAvgEnd", null, 216, 36, 200, 20);
+			lblAvgCalories = Add(p, new Label(), "lblAvgCalories", null, 424, 36, 200, 20);
+			lvCalories = Add(p, new ListView(), "lvCalories", null, 8, 64, 408, 316);
+			lvCalories.Columns.Add("Calories", 100);
+			lvCalories.Columns.Add("Date", 200);
+			lvCalories.View = View.Details;
+			chkShowDateTime.CheckedChanged += (s, e) => LoadCalorieChart();
+			dtAvgStart.ValueChanged += (s, e) => CalculateCalories();
+			dtAvgEnd.ValueChanged += (s, e) => CalculateCalories();
 
 			p = Page("Charts");
 			string[] charts = { "Line Chart", "Bar Chart" };

@@ -1,8 +1,10 @@
 using System;
+using System.Collections.Generic;
 using System.Data.OleDb;
 using System.Drawing;
 using System.Globalization;
 using System.Windows.Forms;
+using Microsoft.VisualBasic;
 using SelviTix;
 
 namespace GalsaLia
@@ -86,14 +88,48 @@ namespace GalsaLia
 				rtfEye.Rtf = s.Notes;
 		}
 
-		// The food diary's table and the calorie chart are not part of this program's files, so
-		// there is nothing here to chart or add up.
+		// The diary's entries, newest first, dated with their time when the box asks for it.
 		private void LoadCalorieChart()
 		{
+			SysDB db = new SysDB();
+			lvCalories.Items.Clear();
+			OleDbCommand cmd = db.GetCommand("select calories, datestamp from hdCalories where userid = @userid order by datestamp desc");
+			cmd.Parameters.AddWithValue("@userid", UserID);
+			OleDbDataReader reader = cmd.ExecuteReader();
+
+			while (reader.Read())
+			{
+				ListViewItem l = new ListViewItem(reader["calories"].ToString());
+				l.SubItems.Add(Strings.FormatDateTime(Convert.ToDateTime(reader["datestamp"], _ci), chkShowDateTime.Checked ? DateFormat.GeneralDate : DateFormat.ShortDate));
+				lvCalories.Items.Add(l);
+			}
+
+			reader.Close();
+			db.CloseConnection();
 		}
 
+		// The daily totals between the two dates, averaged over the days that have entries: all
+		// the calories over the number of those days.
 		private void CalculateCalories()
 		{
+			SysDB db = new SysDB();
+			OleDbCommand cmd = db.GetCommand("select calories, datestamp from hdCalories where userid = @userid and datestamp >= @start and datestamp < @end");
+			cmd.Parameters.AddWithValue("@userid", UserID);
+			cmd.Parameters.AddWithValue("@start", dtAvgStart.Value.Date);
+			cmd.Parameters.AddWithValue("@end", dtAvgEnd.Value.Date.AddDays(1));
+			OleDbDataReader reader = cmd.ExecuteReader();
+			HashSet<DateTime> days = new HashSet<DateTime>();
+			int total = 0;
+
+			while (reader.Read())
+			{
+				days.Add(Convert.ToDateTime(reader["datestamp"], _ci).Date);
+				total += Convert.ToInt32(reader["calories"]);
+			}
+
+			reader.Close();
+			db.CloseConnection();
+			lblAvgCalories.Text = "Average daily calories: " + (days.Count == 0 ? 0 : Math.Round((double) total / days.Count));
 		}
 
 		private void SetRTFFont(Font ft)

@@ -107,6 +107,24 @@ namespace GalsaLia.Tests
 			f.Close();
 		}
 
+		// Two entries on one day and one the next count as two days; one before the range is only
+		// listed.
+		public static void DietDiaryListsAndAveragesDailyTotals()
+		{
+			Install();
+			DateTime day = DateTime.Today.AddDays(-2);
+			foreach (object[] entry in new object[][] { new object[] { 800, day.AddHours(8) }, new object[] { 1000, day.AddHours(12) }, new object[] { 2200, day.AddDays(1) }, new object[] { 2500, day.AddMonths(-2) } })
+				Query(Data, "insert into hdCalories(userid, calories, datestamp) values(1, @p0, @p1)", entry);
+			MainForm f = Open();
+			ListView lv = Get<ListView>(f, "lvCalories");
+			string date = lv.Items[1].SubItems[1].Text;
+			Check(lv.Items.Count == 4 && lv.Items[0].Text == "2200" && lv.Items[3].Text == "2500", "newest first");
+			Check(Get<Label>(f, "lblAvgCalories").Text == "Average daily calories: 2000", Get<Label>(f, "lblAvgCalories").Text);
+			Get<CheckBox>(f, "chkShowDateTime").Checked = true;
+			Check(lv.Items[1].SubItems[1].Text.StartsWith(date) && lv.Items[1].SubItems[1].Text.Length > date.Length, "with its time");
+			f.Close();
+		}
+
 		public static void PrintSelectionIsKept()
 		{
 			Install();
