@@ -122,9 +122,10 @@ Namespace Global.System.Data.OleDb
                 " select * from jetold_" & table & "; drop table jetold_" & table & "; commit;"
         End Function
 
-        ' Rewrites Jet SQL for SQLite: #date# and quoted dates in the current culture's format
-        ' become sortable text, dateadd('n', x, d) adds minutes, counter and memo become integer
-        ' and text. Text inside string literals is left alone but for whole dates.
+        ' Rewrites Jet SQL for SQLite: #date# in Jet's US order, whatever the culture, and quoted
+        ' dates in the current culture's format become sortable text, dateadd('n', x, d) adds
+        ' minutes, counter and memo become integer and text. Text inside string literals is left
+        ' alone but for whole dates.
         Friend Shared Function Translate(ByVal sql As String) As String
             Dim parts As String() = Regex.Split(sql, "('(?:[^']|'')*')")
             For i As Integer = 0 To parts.Length - 1
@@ -135,7 +136,7 @@ Namespace Global.System.Data.OleDb
                         parts(i) = "'" & d.ToString("yyyy-MM-dd HH:mm:ss") & "'"
                     End If
                 Else
-                    parts(i) = Regex.Replace(parts(i), "#([^#]+)#", Function(m) "'" & Date.Parse(m.Groups(1).Value, CultureInfo.CurrentCulture).ToString("yyyy-MM-dd HH:mm:ss") & "'")
+                    parts(i) = Regex.Replace(parts(i), "#([^#]+)#", Function(m) "'" & Date.Parse(m.Groups(1).Value, CultureInfo.InvariantCulture).ToString("yyyy-MM-dd HH:mm:ss") & "'")
                     parts(i) = Regex.Replace(parts(i), "\bcounter\b", "integer", RegexOptions.IgnoreCase)
                     parts(i) = Regex.Replace(parts(i), "\bmemo\b", "text", RegexOptions.IgnoreCase)
                 End If

@@ -154,12 +154,14 @@ Public Class MainAppt
         Dim db As New SysDB
         Dim ndx As Integer = 0
         ' Picks reminders whose time (appointment minus remindmins minutes) is now or earlier. 'n'
-        ' is the minute interval, and the # literal is built from Date.Now as text.
+        ' is the minute interval, and Date.Now goes in as a parameter, whatever the date format.
         Dim sSQL As String = "select r.id as rid, dateadd('n', -r.remindmins, a.datestamp) as remdate, r.original, " _
                             & "r.remindmins, a.datestamp, u.username, a.subject from (selviTixers r inner join hdAppointments a " _
                             & "on a.id = r.apptid) inner join hdUsers u on u.userid = a.userid " _
-                            & "where dateadd('n', -r.remindmins, a.datestamp) <= #" & Date.Now & "#"
-        Dim dr = db.GetReader(sSQL)
+                            & "where dateadd('n', -r.remindmins, a.datestamp) <= @now"
+        Dim cmd = db.GetCommand(sSQL)
+        cmd.Parameters.AddWithValue("@now", Date.Now)
+        Dim dr = cmd.ExecuteReader
         ' This stops the 5-second timer while rows are snoozed, so another Elapsed on the thread
         ' pool does not start a second pass over the same rows.
         t.Stop()
@@ -196,7 +198,7 @@ Public Class MainAppt
     Private Sub Snooze(ByVal id As Integer, ByVal apptdate As Date, ByVal minutes As Integer, ByRef db As SysDB)
         ' The new remindmins puts the next reminder "minutes" from now. With the appointment at
         ' 10:00, now 9:50 and 5 minutes, m = 10 - 5 = 5, so the reminder moves to 9:55. If the
-        ' appointment is past, m goes negative: at 9:40 the result is -15, which still gives 9:55.
+        ' appointment is past, m goes negative: at 10:10 the result is -15, which gives 10:15.
         Dim m As Integer = CInt(DateDiff(DateInterval.Minute, Date.Now, apptdate) - minutes)
         Dim sSQL As String = "update selviTixers set remindmins = " & m & " where id = " & id
         db.Execute(sSQL)

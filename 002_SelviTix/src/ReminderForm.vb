@@ -149,6 +149,9 @@ Public Class ReminderForm
 #Region "List-Related Methods"
     Private Sub PopulateList()
         Dim db As New SysDB
+        ' The selected reminder and snooze length are taken back after the refresh.
+        Dim selectedId As Integer = If(lvReminders.SelectedItems.Count > 0, CType(lvReminders.SelectedItems(0).Tag, ReminderData).ID, -1)
+        Dim selectedTime As Integer = ComboBox1.SelectedIndex
         ' Cleared first so each refresh rebuilds the list entirely from the database.
         lvReminders.Items.Clear()
 
@@ -179,9 +182,11 @@ Public Class ReminderForm
                 item.SubItems.Add(GetStatus(Convert.ToDateTime(dr("datestamp"), _ci)))
                 item.Tag = dateitem
                 lvReminders.Items.Add(item)
+                item.Selected = (dateitem.ID = selectedId)
             End If
         End While
         dr.Close()
+        If lvReminders.SelectedItems.Count > 0 Then ComboBox1.SelectedIndex = selectedTime
 
         db.CloseConnection()
     End Sub

@@ -41,6 +41,16 @@ Module Tests
         Dim lv As ListView = frm.Controls("lvReminders")
         Check(frm.Visible And lv.Items.Count = 1 AndAlso lv.Items(0).Text = "Dentist", "the balloon opens the list")
         frm.Close()
+        ' With the day before the month, the poll still finds the one due reminder.
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+        Dim dueDayFirst As Integer = AddReminder("Optician", 10, 15, 15)
+        Try
+            Invoke(NewMainAppt(), "t_TimerFired", Nothing, Nothing)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Check(RemindMins(dueDayFirst) <= 5 And RemindMins(later) = 15, "day-first culture: " & RemindMins(dueDayFirst))
     End Sub
 
     Public Sub DismissDeletesOnlyTheReminder()
