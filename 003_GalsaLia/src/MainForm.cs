@@ -867,6 +867,7 @@ namespace GalsaLia
                 lvWeight.Items.Add(l);
 			}
 			
+			reader.Close();
 			db.CloseConnection();
 		}
 		
@@ -899,6 +900,7 @@ namespace GalsaLia
                 lvEstrogen.Items.Add(l);
 			}
 			
+			reader.Close();
 			db.CloseConnection();
 		}
 		
