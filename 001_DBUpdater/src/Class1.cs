@@ -163,6 +163,7 @@ namespace DBUpdater
 			AlterFields("hdDoctor", "title", "text(255)");
 			AlterFields("hdDoctor", "creds", "text(255)");
 			AlterFields("hdDoctor", "doctype", "text(255)");
+			db.Close();
 		}
 
 		private bool FieldExists(string tablename, string fieldname)
