@@ -8,7 +8,7 @@ set -e
 src=$(cd "$(dirname "$0")/.." && pwd)
 dest=${1:-$HOME/GalsaLia}
 mkdir -p "$dest"
-cp "$src"/003_GalsaLia/src/bin/Release/net48/* "$src"/001_DBUpdater/src/bin/Release/net48/DBUpdater.exe "$dest"
+cp "$src"/src/GalsaLia/bin/Release/net48/* "$src"/src/DBUpdater/bin/Release/net48/DBUpdater.exe "$dest"
 cd "$dest"
 if [ ! -f data.db ]; then
 	cp data.db.blank data.db
