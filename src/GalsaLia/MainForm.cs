@@ -355,7 +355,6 @@ namespace GalsaLia
 				// different item is chosen.
 				if (LastSuppIndex == lbSupplements.SelectedIndex)
 				{
-					Supplement oldsupp = (Supplement) lbSupplements.SelectedItem;
 				}
 				else
 				{
@@ -418,7 +417,6 @@ namespace GalsaLia
 				
 				if (LastPrescIndex == lbPrescriptions.SelectedIndex)
 				{
-					Prescription oldpresc = (Prescription) lbPrescriptions.SelectedItem;
 				}
 				else
 				{
@@ -663,7 +661,6 @@ namespace GalsaLia
 		
 		private void LoadPrint()
 		{
-			string printstring = "";
 			SysDB db = new SysDB();
 			
 			// All boxes are cleared first so a missing or empty saved value leaves every section
