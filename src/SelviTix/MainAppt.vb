@@ -110,7 +110,7 @@ Public Class MainAppt
 
     End Sub
 
-    Private Sub nicon_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles nicon.BalloonClick
+    Private Sub nicon_BalloonClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles nicon.BalloonClick
         ShowReminders()
     End Sub
 

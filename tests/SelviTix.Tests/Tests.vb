@@ -1,5 +1,5 @@
-' The jobs of SelviTix, run as the program joins them, on a data.db beside this test program.
-' Each public method is a test; Main runs them all and fails when one fails.
+' SelviTix's tray, reminder list and launcher, run as the program joins them, on a data.db beside
+' this test program. Each public method is a test; Main runs them all and fails when one fails.
 Imports System.Reflection
 
 Module Tests
@@ -36,7 +36,7 @@ Module Tests
         Dim mins As Integer = RemindMins(due)
         Check(mins >= 4 And mins <= 5, "snoozed to 5 minutes before now + 5: " & mins)
         Check(RemindMins(later) = 15, "a reminder not yet due is left")
-        Invoke(appt, "nicon_Click", Nothing, EventArgs.Empty)
+        Invoke(appt, "nicon_BalloonClick", Nothing, EventArgs.Empty)
         Dim frm As ReminderForm = Field(appt, "frm")
         Dim lv As ListView = frm.Controls("lvReminders")
         Check(frm.Visible And lv.Items.Count = 1 AndAlso lv.Items(0).Text = "Dentist", "the balloon opens the list")
